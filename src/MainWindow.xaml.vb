@@ -43,6 +43,7 @@ Public Class MainWindow
                 Dim line = reader.ReadLine()
 
                 If line.Trim = "" Then
+                    lineNum += 1
                     Continue Do
                 End If
 
