@@ -127,6 +127,7 @@ Public Class MainWindow
                 Throw New Exception($"Storage Box responded with error status code {response.StatusCode}.")
             End If
         Catch ex As Exception
+            MessageBox.Show(ex.Message, "Error", MessageBoxButton.OK, MessageBoxImage.Error)
         End Try
     End Sub
 
