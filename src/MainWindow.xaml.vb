@@ -53,8 +53,8 @@ Public Class MainWindow
                     Throw New Exception($"Database file is invalid. Line {lineNum} is missing component postion coordinates.")
                 End If
 
-                Dim positionXStr = parts(parts.Length-1)
-                Dim positionYStr = parts(parts.Length-2)
+                Dim positionXStr = parts(parts.Length-2)
+                Dim positionYStr = parts(parts.Length-1)
                 ' Only the last two fields are coordinates, and everything before them is
                 ' rejoined, so names may contain commas: "Cap, 10uF,12,34" gives the name "Cap,
                 ' 10uF".
@@ -109,7 +109,7 @@ Public Class MainWindow
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("FilteredComponents"))
     End Sub
 
-    Private Sub Button_Click(sender As Button, e As RoutedEventArgs)
+    Private Async Sub Button_Click(sender As Button, e As RoutedEventArgs)
         ' Tag is bound to the row's Component in the item template.
         Dim component = DirectCast(sender.Tag, Component)
         Dim client As New HttpClient()
@@ -121,13 +121,15 @@ Public Class MainWindow
 
             ' The address text is inserted as typed, so a host:port value also works.
             Dim request = client.GetAsync("http://" & txtIp.Text & $"/reach/{component.PositionX}/{component.PositionY}")
-            Dim response As HttpResponseMessage = request.GetAwaiter().GetResult()
+            Dim response As HttpResponseMessage = Await request
 
             If response.StatusCode <> Net.HttpStatusCode.OK Then
                 Throw New Exception($"Storage Box responded with error status code {response.StatusCode}.")
             End If
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error", MessageBoxButton.OK, MessageBoxImage.Error)
+        Finally
+            client.Dispose()
         End Try
     End Sub
 
