@@ -116,12 +116,11 @@ Public Class MainWindow
 
         Try
             If txtIp.Text.Trim = "" Then
-                Throw New Exception($"Missing Storage Box IP address in top textbox.")
+                Throw New Exception("Missing Storage Box IP address in top textbox.")
             End If
 
             ' The address text is inserted as typed, so a host:port value also works.
-            Dim request = client.GetAsync("http://" & txtIp.Text & $"/reach/{component.PositionX}/{component.PositionY}")
-            Dim response As HttpResponseMessage = Await request
+            Dim response = Await client.GetAsync("http://" & txtIp.Text & $"/reach/{component.PositionX}/{component.PositionY}")
 
             If response.StatusCode <> Net.HttpStatusCode.OK Then
                 Throw New Exception($"Storage Box responded with error status code {response.StatusCode}.")
